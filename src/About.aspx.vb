@@ -1,0 +1,8 @@
+Public Class About
+    Inherits System.Web.UI.Page
+
+    Protected Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+
+    End Sub
+
+End Class
