@@ -1,6 +1,7 @@
 Imports System.Net
 Imports System.Net.Http
 Imports System.Text.RegularExpressions
+Imports netDumbster.smtp
 Imports Xunit
 
 ' Runs against the site that `./run test` serves at http://localhost:8080/.
@@ -9,6 +10,36 @@ Public Class SiteTests
 
     Private Function Fetch(ByVal Path As String) As String
         Return Client.GetStringAsync(Path).Result
+    End Function
+
+    Private Shared Function Pair(ByVal Name As String, ByVal Value As String) As KeyValuePair(Of String, String)
+        Return New KeyValuePair(Of String, String)(Name, Value)
+    End Function
+
+    Private Shared Function Code(ByVal Page As String) As String
+        Return Regex.Match(Page, "<span id=""ccValidate"">(\w+)</span>").Groups(1).Value
+    End Function
+
+    ' Posts Default.aspx as a browser does: __VIEWSTATE, the fields in form order, then the image's
+    ' click point (when EventTarget is empty) and __EVENTTARGET, __EVENTARGUMENT.
+    Private Function Post(ByVal Page As String, ByVal Fields As IEnumerable(Of KeyValuePair(Of String, String)), Optional ByVal EventTarget As String = "", Optional ByVal Host As String = Nothing) As HttpResponseMessage
+        Dim All As New List(Of KeyValuePair(Of String, String)) From {Pair("__VIEWSTATE", Regex.Match(Page, "id=""__VIEWSTATE"" value=""([^""]*)""").Groups(1).Value)}
+        All.AddRange(Fields)
+        If EventTarget = "" Then All.AddRange({Pair("ImageButton1.x", "12"), Pair("ImageButton1.y", "7")})
+        All.AddRange({Pair("__EVENTTARGET", EventTarget), Pair("__EVENTARGUMENT", "")})
+        Dim Request As New HttpRequestMessage(HttpMethod.Post, "Default.aspx") With {.Content = New FormUrlEncodedContent(All)}
+        If Host IsNot Nothing Then Request.Headers.Host = Host
+        Return Client.SendAsync(Request).Result
+    End Function
+
+    ' Opens the form and submits it filled in, with the captcha code it showed.
+    Private Function SubmitInquiry(ByVal ConfirmEmail As String, Optional ByVal Host As String = Nothing) As HttpResponseMessage
+        Dim Page = Fetch("Default.aspx")
+        Return Post(Page, {Pair("Contact_Name", "Ann Lee"), Pair("Business_Name", "Lee Books"), Pair("Phone_Number", "555-0100"),
+                           Pair("Email_Address", "ann@lee-books.test"), Pair("Do_you_accept_credit_cards", "Do_you_accept_credit_cards_Yes"),
+                           Pair("Charge_Method", "In person"), Pair("Charge_Method", "Online"), Pair("Business_State", "Texas"),
+                           Pair("Product_or_services", "Books"), Pair("Comments", "Call after noon"), Pair("ConfirmEmail", ConfirmEmail),
+                           Pair("CaptchaText", Code(Page)), Pair("Email_Subject", "Merchant Services Inquiry")}, Host:=Host)
     End Function
 
     <Fact>
@@ -22,5 +53,34 @@ Public Class SiteTests
         Next
         Assert.Matches("<span id=""ccValidate"">[A-Z0-9]{5}</span>", Page)
         Assert.Contains("merchant services", Fetch("About.aspx"))
+    End Sub
+
+    <Theory>
+    <InlineData("Confirm_Email", 2)>
+    <InlineData("Confirm_Email_No", 1)>
+    Public Sub SubmissionMailsTheOwnerAndACopyOnRequest(ByVal ConfirmEmail As String, ByVal Mails As Integer)
+        Using Smtp = SimpleSmtpServer.Start(2525)
+            Dim Response = SubmitInquiry(ConfirmEmail)
+            Assert.EndsWith("/Thankyou.aspx", Response.Headers.Location.OriginalString)
+            Assert.Equal(Mails, Smtp.ReceivedEmailCount)
+            Assert.Equal(If(Mails = 2, {"ann@lee-books.test", "owner@localhost"}, {"owner@localhost"}), Smtp.ReceivedEmail.Select(Function(M) M.ToAddresses(0).Address).OrderBy(Function(A) A))
+            For Each Message In Smtp.ReceivedEmail
+                Assert.Equal("Merchant Services Inquiry", Message.Subject)
+                Dim Body = Message.MessageParts(0).BodyData
+                Assert.StartsWith("A visitor sent this merchant services inquiry:", Body)
+                Assert.EndsWith("End of the inquiry.", Body)
+                For Each Line In {"Contact_Name = Ann Lee", "Phone_Number = 555-0100", "Charge_Method = In person,Online",
+                                  "ConfirmEmail = " & ConfirmEmail, "Email_Subject = Merchant Services Inquiry"}
+                    Assert.Matches("(?m)^" & Line & "\r?$", Body)
+                Next
+                Assert.DoesNotContain("__", Body)
+                Assert.DoesNotContain("ImageButton1", Body)
+            Next
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SubmissionWithTheMailServerDownSaysSo()
+        Assert.Contains("Can't Send the Email!!", SubmitInquiry("Confirm_Email").Content.ReadAsStringAsync().Result)
     End Sub
 End Class

@@ -1,0 +1,1 @@
+<%@ Application Inherits="aspnetFormEmail.Global_asax" %>
