@@ -8,6 +8,11 @@ Imports Xunit
 Public Class SiteTests
     Private ReadOnly Client As New HttpClient(New HttpClientHandler With {.AllowAutoRedirect = False, .CookieContainer = New CookieContainer()}) With {.BaseAddress = New Uri("http://localhost:8080/")}
 
+    ' A browser's name, so that the pages render their validators' scripts, as a browser gets them.
+    Public Sub New()
+        Client.DefaultRequestHeaders.UserAgent.ParseAdd("Mozilla/5.0 (X11; Linux x86_64) AppleWebKit/537.36 (KHTML, like Gecko) Chrome/120.0 Safari/537.36")
+    End Sub
+
     Private Function Fetch(ByVal Path As String) As String
         Return Client.GetStringAsync(Path).Result
     End Function
@@ -82,5 +87,30 @@ Public Class SiteTests
     <Fact>
     Public Sub SubmissionWithTheMailServerDownSaysSo()
         Assert.Contains("Can't Send the Email!!", SubmitInquiry("Confirm_Email").Content.ReadAsStringAsync().Result)
+    End Sub
+
+    <Fact>
+    Public Sub CaptchaVerdict_AWrongCodeAsksAgain_TheRightCodeClearsIt()
+        Dim Page = Post(Fetch("Default.aspx"), {Pair("CaptchaText", "WRONG"), Pair("Email_Subject", "Merchant Services Inquiry")}, "CaptchaText").Content.ReadAsStringAsync().Result
+        Assert.Contains("<span id=""MyResult"">Please Try Again !</span>", Page)
+        Assert.DoesNotContain("value=""WRONG""", Page)
+        Assert.DoesNotContain("CaptchValidator.enabled = ""False""", Page)
+        Page = Post(Page, {Pair("CaptchaText", Code(Page)), Pair("Email_Subject", "Merchant Services Inquiry")}, "CaptchaText").Content.ReadAsStringAsync().Result
+        Assert.Contains("<span id=""MyResult"" class=""aspNetDisabled""></span>", Page)
+        Assert.Contains("CaptchValidator.enabled = ""False""", Page)
+    End Sub
+
+    <Fact>
+    Public Sub SubmissionUnderADottedNameIsSentToRegisterAndNotMailed()
+        Using Smtp = SimpleSmtpServer.Start(2525)
+            Dim Response = SubmitInquiry("Confirm_Email", "www.lee-books.test")
+            Assert.Equal("http://regsvc.licensing.example/registration/register.aspx?Product=1001&Domain=lee-books.test&Ver=2", Response.Headers.Location.OriginalString)
+            Assert.Equal(0, Smtp.ReceivedEmailCount)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ErrorPageShowsItsMessage()
+        Assert.Contains(">XML Error<br> Error: NameResolutionFailure<", Fetch("ErrorPage.aspx?ErrorMsg=" & Uri.EscapeDataString("XML Error<br> Error: NameResolutionFailure")))
     End Sub
 End Class
