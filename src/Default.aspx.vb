@@ -148,7 +148,7 @@ Public Class _Default
         Dim FromForm As New FormAnswered
         '' === Build SubText with all the fields
         ''' === All Validators are Checked
-        For X = 1 To Request.Form.Count - 5
+        For X = 1 To Request.Form.Count - 6
             '' === Fetch the field name
             FieldName = Request.Form.Keys(X)
             PartNames = FieldName.Split("$")

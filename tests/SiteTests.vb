@@ -25,13 +25,15 @@ Public Class SiteTests
         Return Regex.Match(Page, "<span id=""ccValidate"">(\w+)</span>").Groups(1).Value
     End Function
 
-    ' Posts Default.aspx as a browser does: __VIEWSTATE, the fields in form order, then the image's
-    ' click point (when EventTarget is empty) and __EVENTTARGET, __EVENTARGUMENT.
-    Private Function Post(ByVal Page As String, ByVal Fields As IEnumerable(Of KeyValuePair(Of String, String)), Optional ByVal EventTarget As String = "", Optional ByVal Host As String = Nothing) As HttpResponseMessage
-        Dim All As New List(Of KeyValuePair(Of String, String)) From {Pair("__VIEWSTATE", Regex.Match(Page, "id=""__VIEWSTATE"" value=""([^""]*)""").Groups(1).Value)}
-        All.AddRange(Fields)
-        If EventTarget = "" Then All.AddRange({Pair("ImageButton1.x", "12"), Pair("ImageButton1.y", "7")})
-        All.AddRange({Pair("__EVENTTARGET", EventTarget), Pair("__EVENTARGUMENT", "")})
+    ' Posts Default.aspx as a browser does: the page's first hidden field (__VIEWSTATE), the fields in form order,
+    ' the image's click point when ImageButton1 posts, then the page's other hidden fields, in the order the page
+    ' has them, with __EVENTTARGET naming the control that posts, as the page's script sets it.
+    Private Function Post(ByVal Page As String, ByVal Fields As IEnumerable(Of KeyValuePair(Of String, String)), Optional ByVal EventTarget As String = "ImageButton1", Optional ByVal Host As String = Nothing) As HttpResponseMessage
+        Dim Hidden = Regex.Matches(Page, "<input type=""hidden"" name=""(__\w+)"" id=""\w+"" value=""([^""]*)""").Cast(Of Match)().
+            Select(Function(M) Pair(M.Groups(1).Value, If(M.Groups(1).Value = "__EVENTTARGET", EventTarget, M.Groups(2).Value))).ToList()
+        Dim All = Hidden.Take(1).Concat(Fields).ToList()
+        If EventTarget = "ImageButton1" Then All.AddRange({Pair("ImageButton1.x", "12"), Pair("ImageButton1.y", "7")})
+        All.AddRange(Hidden.Skip(1))
         Dim Request As New HttpRequestMessage(HttpMethod.Post, "Default.aspx") With {.Content = New FormUrlEncodedContent(All)}
         If Host IsNot Nothing Then Request.Headers.Host = Host
         Return Client.SendAsync(Request).Result
