@@ -78,6 +78,7 @@ Public Class _Default
     Protected Sub Button1_Click(ByVal sender As Object, ByVal e As EventArgs)
         Dim objregister As New LR2.RegLog
         objregister.registerlog("1001")
+        If Not Page.IsValid Then Exit Sub
         Dim MyBody As String
         MyBody = ReadEmailBody()
         MyBody = Replace(MyBody, "<Substitute>", subText)
@@ -176,6 +177,7 @@ Public Class _Default
     Protected Sub ImageButton1_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles ImageButton1.Click
         Dim objregister As New LR2.RegLog
         objregister.registerlog("1001")
+        If Not Page.IsValid Then Exit Sub
         Dim MyBody As String
         MyBody = ReadEmailBody()
         MyBody = Replace(MyBody, "<Substitute>", subText)

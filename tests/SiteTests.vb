@@ -39,14 +39,14 @@ Public Class SiteTests
         Return Client.SendAsync(Request).Result
     End Function
 
-    ' Opens the form and submits it filled in, with the captcha code it showed.
-    Private Function SubmitInquiry(ByVal ConfirmEmail As String, Optional ByVal Host As String = Nothing) As HttpResponseMessage
+    ' Opens the form and submits it filled in, with the captcha code it showed unless another is given.
+    Private Function SubmitInquiry(ByVal ConfirmEmail As String, Optional ByVal Host As String = Nothing, Optional ByVal Captcha As String = Nothing) As HttpResponseMessage
         Dim Page = Fetch("Default.aspx")
         Return Post(Page, {Pair("Contact_Name", "Ann Lee"), Pair("Business_Name", "Lee Books"), Pair("Phone_Number", "555-0100"),
                            Pair("Email_Address", "ann@lee-books.test"), Pair("Do_you_accept_credit_cards", "Do_you_accept_credit_cards_Yes"),
                            Pair("Charge_Method", "In person"), Pair("Charge_Method", "Online"), Pair("Business_State", "Texas"),
                            Pair("Product_or_services", "Books"), Pair("Comments", "Call after noon"), Pair("ConfirmEmail", ConfirmEmail),
-                           Pair("CaptchaText", Code(Page)), Pair("Email_Subject", "Merchant Services Inquiry")}, Host:=Host)
+                           Pair("CaptchaText", If(Captcha, Code(Page))), Pair("Email_Subject", "Merchant Services Inquiry")}, Host:=Host)
     End Function
 
     <Fact>
@@ -83,6 +83,14 @@ Public Class SiteTests
                 Assert.DoesNotContain("__", Body)
                 Assert.DoesNotContain("ImageButton1", Body)
             Next
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SubmissionWithAWrongCaptchaCodeIsNotMailed()
+        Using Smtp = SimpleSmtpServer.Start(2525)
+            Assert.Contains("<span id=""MyResult"">Please Try Again !</span>", SubmitInquiry("Confirm_Email", Captcha:="WRONG").Content.ReadAsStringAsync().Result)
+            Assert.Equal(0, Smtp.ReceivedEmailCount)
         End Using
     End Sub
 
