@@ -50,7 +50,7 @@
  <asp:TextBox ID="CaptchaText" runat="server" AutoPostBack="True" />
  <asp:RequiredFieldValidator ID="CaptchValidator" runat="server" ControlToValidate="CaptchaText" ErrorMessage="Type the code">*</asp:RequiredFieldValidator>
  <asp:Label ID="MyResult" runat="server" /></p>
-<asp:HiddenField ID="Email_Subject" runat="server" Value="Merchant Services Inquiry" />
+<asp:HiddenField ID="Email_Subject" runat="server" Value="<%$ AppSettings:EmailSubject %>" />
 <asp:ImageButton ID="ImageButton1" runat="server" ImageUrl="~/submit.gif" AlternateText="Submit" Width="120" Height="30" />
 </form>
 </body>

@@ -66,7 +66,7 @@ Public Class _Default
         subText = MyForm.fsubText
         WantsCopy = MyForm.fWantsCopy
         EmailToAddress = MyForm.fEmailToAddress
-        EmailSubject = MyForm.fEmailSubject
+        EmailSubject = CType(Session("EmailSubject"), String)
         '   # ------ Email Settings -----
         EmailFromAddress = CType(Session("EmailFromAddress"), String)
         EmailPassword = CType(Session("EmailPassword"), String)

@@ -40,13 +40,14 @@ Public Class SiteTests
     End Function
 
     ' Opens the form and submits it filled in, with the captcha code it showed unless another is given.
-    Private Function SubmitInquiry(ByVal ConfirmEmail As String, Optional ByVal Host As String = Nothing, Optional ByVal Captcha As String = Nothing) As HttpResponseMessage
+    Private Function SubmitInquiry(ByVal ConfirmEmail As String, Optional ByVal Host As String = Nothing, Optional ByVal Captcha As String = Nothing,
+                                   Optional ByVal Subject As String = "Merchant Services Inquiry") As HttpResponseMessage
         Dim Page = Fetch("Default.aspx")
         Return Post(Page, {Pair("Contact_Name", "Ann Lee"), Pair("Business_Name", "Lee Books"), Pair("Phone_Number", "555-0100"),
                            Pair("Email_Address", "ann@lee-books.test"), Pair("Do_you_accept_credit_cards", "Do_you_accept_credit_cards_Yes"),
                            Pair("Charge_Method", "In person"), Pair("Charge_Method", "Online"), Pair("Business_State", "Texas"),
                            Pair("Product_or_services", "Books"), Pair("Comments", "Call after noon"), Pair("ConfirmEmail", ConfirmEmail),
-                           Pair("CaptchaText", If(Captcha, Code(Page))), Pair("Email_Subject", "Merchant Services Inquiry")}, Host:=Host)
+                           Pair("CaptchaText", If(Captcha, Code(Page))), Pair("Email_Subject", Subject)}, Host:=Host)
     End Function
 
     <Fact>
@@ -91,6 +92,14 @@ Public Class SiteTests
         Using Smtp = SimpleSmtpServer.Start(2525)
             Assert.Contains("<span id=""MyResult"">Please Try Again !</span>", SubmitInquiry("Confirm_Email", Captcha:="WRONG").Content.ReadAsStringAsync().Result)
             Assert.Equal(0, Smtp.ReceivedEmailCount)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SubmissionMailsTheSiteSubjectNotAnEditedOne()
+        Using Smtp = SimpleSmtpServer.Start(2525)
+            SubmitInquiry("Confirm_Email", Subject:="Cheap offers")
+            Assert.Equal({"Merchant Services Inquiry", "Merchant Services Inquiry"}, Smtp.ReceivedEmail.Select(Function(M) M.Subject))
         End Using
     End Sub
 
