@@ -123,6 +123,9 @@ Public Class _Default
         Catch e As Exception
             Response.Write("Can't Send the Email!! <br>Error: " + e.ToString)
             Response.End()
+        Finally
+            MyMailMessage.Dispose()
+            MySMTPClient.Dispose()
         End Try
     End Sub
     Protected Function ReadEmailBody()
